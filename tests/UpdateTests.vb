@@ -1,5 +1,4 @@
 ' Runs the library against the MU web service stand-in (stubs/MUService/start), as a handheld application would.
-Imports System.IO
 
 Public Class UpdateTests
 

@@ -1,8 +1,6 @@
 ' Stand-in for the MU web service (MU.asmx), which is not part of this project: it serves the
 ' updates kept under Updates/<AppName>/, listed in that folder's Updates.txt, to the library's
 ' MUService proxy. 0 is success; 1 is an error, with the reason in sError.
-Imports System.IO
-Imports System.Web.Services
 
 <WebService(Namespace:="http://calnenex.com/MU/MUService")> _
 Public Class MUService
