@@ -249,6 +249,7 @@ eh:
 
         ' Read in all of the configuration information from the INI file, and assign it to the Configuration Variable
         sFileContents = Trim(oSR.ReadToEnd)
+        oSR.Close()
 
         Return 0
 eh:
@@ -286,6 +287,7 @@ eh:
 Exit Function
 eh:
         m_sLastError = "Error (" & Me.GetType().ToString & ".WriteFile): " & m_sURL & " - " & Err.Number & " - " & Err.Description
+        If Not oFS Is Nothing Then oFS.Close()
         WriteFile = iRetCode
     End Function
 
