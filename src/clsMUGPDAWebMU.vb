@@ -298,8 +298,7 @@ eh:
                                                         ByVal request As System.Net.WebRequest, _
                                                         ByVal certificateProblem As Integer) As Boolean _
                                                         Implements System.Net.ICertificatePolicy.CheckValidationResult
-            Dim b As Boolean = (certificateProblem = 0)
-            Return b
+            Return (certificateProblem = 0)
         End Function
     End Class
 End Class
